@@ -39,7 +39,7 @@ Public Class FormNetwork
         dg1.Rows.Add()
 
         'allign header text center
-        Dim DG_HeaderCellStyle As DataGridViewCellStyle = New DataGridViewCellStyle
+        Dim DG_HeaderCellStyle As DataGridViewCellStyle = New DataGridViewCellStyle(dg1.DefaultCellStyle)
         DG_HeaderCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
         dg1.DefaultCellStyle = DG_HeaderCellStyle
         dg1.ColumnHeadersVisible = False
