@@ -1,7 +1,7 @@
 Imports System.IO
 
 Public Class FormMain
-    Private DutControl As iVIBEcontrol
+    Friend DutControl As iVIBEcontrol
 
     ''' <summary>
     ''' Creates the board, its SPI port and device, the ADIS16000 register map and commands from
