@@ -62,6 +62,7 @@ Public Class FormUSB
             lblCompileTime.Text = ""
             lblGUID.Text = ""
             Status2.Text = "No connection"
+            connectStatus.BFconnected = False
             UpdateButtons(False)
         End Try
 

@@ -56,6 +56,7 @@ Public Class DeviceTests
         ctl.AquireBufData()
         ctl.Trigger()
         Assert.True(ctl.waitForNetCapture())
+        Assert.Equal(&H10UI, Read("COMMAND_16K"))
 
         Assert.Equal(4, ctl.sensorSelected)
         Assert.Equal({50.0, 100, -50, -100, 50}, ctl.Sensor(1).dataX.Take(5))
@@ -80,7 +81,7 @@ Public Class DeviceTests
         Assert.True(ctl.waitForCapture())
         Assert.Equal({25.0, 50, 65436 / 4, 65336 / 4}, ctl.Sensor(1).dataX.Take(4))
         Assert.Equal(256, ctl.Sensor(1).dataX.Length)
-        Assert.True(Reg("X_BUF").IsTwosComp)
+        Assert.Equal({100.0, 10, 200, 20, -100, -10}, ctl.readSelectedAxis({Reg("X_BUF"), Reg("Y_BUF")}, 3))
     End Sub
 
     <Fact>

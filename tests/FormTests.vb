@@ -44,7 +44,8 @@ Public Class FormTests
 
         Assert.Equal({"No connection", "Jan 02 2017 08:15:00|3.2.1|0f8fad5b-d9cb-469f-a165-70867728950e|Connected|LightGreen",
                       "Connected", "No connection|True"}, seen)
-        Assert.Equal("Ready", main.StatusGeneral.Text)
+        Assert.Equal("NO USB connection", main.StatusUSB.Text)
+        Assert.False(main.ButtonNetwork.Enabled)
     End Sub
 
     <Fact>
