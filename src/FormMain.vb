@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class FormMain
     Friend DutControl As iVIBEcontrol
 
@@ -13,8 +11,8 @@ Public Class FormMain
         Sdp = New AdisApi.AdisBase
         Spi = New AdisApi.iSensorSpi(Sdp)
         Dut = New adisInterface.EVALADIS_SDP.SpiDut(Spi)
-        Reg = New RegMapClasses.RegMapCollection(Path.Combine(dataPath, "ADIS16000_RegMap.csv"))
-        Dim commands As New RegMapClasses.CommandCollection(Path.Combine(dataPath, "ADIS16000_Commands.csv"))
+        Reg = New RegMapClasses.RegMapCollection(IO.Path.Combine(dataPath, "ADIS16000_RegMap.csv"))
+        Dim commands As New RegMapClasses.CommandCollection(IO.Path.Combine(dataPath, "ADIS16000_Commands.csv"))
         DutControl = New adis16000control(Reg, Dut, commands, Spi, Sdp)
         progUt = New gUtilities
         connectStatus = New gUtilities.StatusClass
