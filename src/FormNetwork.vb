@@ -163,7 +163,7 @@ Public Class FormNetwork
             End If
         Next z
         dg1.ClearSelection()
-        dg1.Item(1, 2).Selected = True
+        dg1.CurrentCell = dg1.Item(1, 2)
 
     End Sub
     ''' <summary>
@@ -193,14 +193,14 @@ Public Class FormNetwork
         ' remove never act on index 0.
         If dg1.CurrentRow.Index = 0 Then
             dg1.ClearSelection()
-            dg1.Item(1, 1).Selected = True
+            dg1.CurrentCell = dg1.Item(1, 1)
         End If
     End Sub
 
     Private Sub dg1_CellMouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles dg1.CellMouseDoubleClick
         If dg1.CurrentRow.Index = 0 Then
             dg1.ClearSelection()
-            dg1.Item(1, 1).Selected = True
+            dg1.CurrentCell = dg1.Item(1, 1)
         End If
     End Sub
 
