@@ -29,4 +29,9 @@ Public Class FormMain
         DutControl.initializeDUT(16000, Spi)
         FormNetwork.ShowDialog(DutControl)
     End Sub
+
+    Private Sub FormMain_FormClosed(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+        ' Disposes Set Channel while its font is alive: a message box it owned is not finalized into its layout at exit.
+        My.Forms.FormNetworkChannel = Nothing
+    End Sub
 End Class
