@@ -71,13 +71,15 @@ Public Class gUtilities
                     'Connect to the Firmware we just downloaded.
                     Sdp.ConnectWithDialog(UsbInterfaceBaseAddress, 0L) ' Find and connect to the USB card if  there is one.
                 Catch ex As Exception
-                    ' Only errors whose message contains "path" raise a prompt. Other failures
-                    ' here show nothing, and BFconnected stays True.
-                    If ex.Message.Contains("path") Then
-                        MsgStr = "Error encountered while updating EVAL-ADIS Firmware."
-                        MsgStr = MsgStr & vbCrLf & vbCrLf & "Error Message: " & ex.Message
-                        Dim result As Integer = MessageBox.Show(MsgStr, Application.ProductName, MessageBoxButtons.RetryCancel, MessageBoxIcon.Exclamation)
-                        If result = DialogResult.Cancel Then Connection_Failed = True
+                    ' Every failure here raises the prompt. Retry runs the loop again from the
+                    ' first connect; Cancel ends it with BFconnected False.
+                    Connection_Sucessfull = False
+                    MsgStr = "Error encountered while updating EVAL-ADIS Firmware."
+                    MsgStr = MsgStr & vbCrLf & vbCrLf & "Error Message: " & ex.Message
+                    Dim result As Integer = MessageBox.Show(MsgStr, Application.ProductName, MessageBoxButtons.RetryCancel, MessageBoxIcon.Exclamation)
+                    If result = DialogResult.Cancel Then
+                        Connection_Failed = True
+                        connectStatus.BFconnected = False
                     End If
                 Finally
                     ' This runs on success and on failure, so no temporary firmware file is left

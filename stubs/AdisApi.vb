@@ -28,6 +28,7 @@ Namespace AdisApi
 
         Public Sub ConnectWithDialog(ByVal baseAddress As Long, ByVal options As Long)
             Dim boardFile As String = Environment.GetEnvironmentVariable("EVAL_ADIS_BOARD")
+            connected = False
             If String.IsNullOrEmpty(boardFile) OrElse Not File.Exists(boardFile) Then
                 Throw New IOException("No EVAL-ADIS board found.")
             End If

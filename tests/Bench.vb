@@ -110,14 +110,14 @@ Friend Class Dialogs
         Return Me
     End Function
 
-    ''' <summary>Closes the next message box that opens, keeping its text.</summary>
-    Friend Function Answer() As Dialogs
+    ''' <summary>Closes the next message box that opens, or answers it with the result, keeping its text.</summary>
+    Friend Function Answer(Optional ByVal result As DialogResult = DialogResult.None) As Dialogs
         Return Once(Function() MessageForm() IsNot Nothing,
                     Sub()
                         Dim f As Form = MessageForm()
                         Dim field As FieldInfo = f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         Messages.Add(If(field IsNot Nothing, CStr(field.GetValue(f)), f.Controls.OfType(Of Label).First().Text))
-                        f.Close()
+                        If result = DialogResult.None Then f.Close() Else f.DialogResult = result
                     End Sub)
     End Function
 

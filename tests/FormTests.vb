@@ -1,3 +1,5 @@
+Imports System.IO
+
 ''' <summary>
 ''' The screens as a user reaches them from FormMain: start, USB utilities, network control, set
 ''' channel and the channel search.
@@ -64,6 +66,35 @@ Public Class FormTests
         Assert.StartsWith("Unable to connect to an EVAL-ADIS board.", d.Messages.Single())
         Assert.Equal("No connection", status)
         Assert.Equal("NO USB connection", main.StatusUSB.Text)
+    End Sub
+
+    <Fact>
+    Public Sub FailedFirmwareUpdateRetriesOrCancels()
+        Dim main As FormMain = Start(Board, connect:=False)
+        Dim boardFile As String = Environment.GetEnvironmentVariable("EVAL_ADIS_BOARD")
+        ' The board is lost while the firmware message is up, once per lose; it comes back as
+        ' version 4, which only a connect made by Retry reads.
+        Dim lose As Boolean = True
+        AddHandler Forms.FormMessage.VisibleChanged,
+            Sub()
+                If Forms.FormMessage.Visible AndAlso lose Then File.Delete(boardFile)
+                lose = False
+            End Sub
+        Dim connected As Boolean
+        Dim retry As New Dialogs
+        retry.Once(Function() Not File.Exists(boardFile), Sub() File.WriteAllText(boardFile, Board.Replace("version 3", "version 4"))) _
+             .Answer(DialogResult.Retry).Run(Sub() connected = gUtilities.ScanForBlackFin())
+        Assert.True(connected)
+        Assert.Equal(4, Sdp.GetVersion().AdisMajorRev)
+
+        lose = True
+        Dim cancel As New Dialogs
+        cancel.Answer(DialogResult.Cancel).Run(Sub() connected = gUtilities.ScanForBlackFin())
+        Assert.False(connected)
+        Assert.Equal("NO USB connection", main.StatusUSB.Text)
+        For Each d As Dialogs In {retry, cancel}
+            Assert.StartsWith("Error encountered while updating EVAL-ADIS Firmware.", d.Messages.Single())
+        Next
     End Sub
 
     <Fact>
