@@ -170,13 +170,19 @@ Public Class FormTests
                    Next
                    seen.Add(Read("TX_POWER_CTRL_16K").ToString("X4"))
                    seen.Add(GridStatus())
+                   ' A board lost partway through the sequence leaves the window usable. Busy is
+                   ' cleared here only so that the window closes, and the test ends, either way.
+                   Sdp.Disconnect()
+                   Assert.Throws(Of InvalidOperationException)(Sub() ch.ButtonSetChannel.PerformClick())
+                   seen.Add(ch.ButtonSetChannel.Enabled.ToString)
+                   ch.Busy = False
                    ch.Close()
                    Forms.FormNetwork.Close()
                End Sub)
         d.Run(Sub() main.ButtonNetwork.PerformClick())
 
         Assert.Equal({"Channel number must be a unitary integer.", "ERROR, channelNumber > 50; sub writeChannel"}, d.Messages)
-        Assert.Equal({"10", "0A1F", "1:0C15", "2:0C15", "3:0A15", "4:0C00", "0C1F", "Active Active Active na na na"}, seen)
+        Assert.Equal({"10", "0A1F", "1:0C15", "2:0C15", "3:0A15", "4:0C00", "0C1F", "Active Active Active na na na", "True"}, seen)
     End Sub
 
     <Fact>
