@@ -46,8 +46,8 @@ Public Class FormNetworkSearch
         LabelSearching.Visible = True
         SearchInProgress = True
         channelChanged = True
-        ' Every Start or Resume blanks the whole grid, including results from earlier channels.
-        clearAllCellData()
+        ' A Start at channel 0 blanks the whole grid; a Resume keeps the results of earlier channels.
+        If channelNum = 0 Then clearAllCellData()
         ' The scan runs on the UI thread. Pause only clears SearchInProgress, so the loop stops
         ' after the current channel has been scanned and its wait has ended.
         While SearchInProgress And (channelNum < 51)
@@ -170,9 +170,9 @@ Public Class FormNetworkSearch
         LabelSearching.BackColor = Color.White
         LabelSearching.Text = "Search Paused"
         If channelChanged Then
-            ' channelNum has already been advanced past the last channel set. For example, pausing
-            ' after channel 7 reports 7.
-            MsgBox("The adis16000 channel has been set to ( " & (channelNum - 1).ToString & " )" & vbCrLf & vbCrLf & _
+            ' The channel is read back from the base, so a close in the middle of a channel's scan
+            ' reports that channel and a pause after channel 7 reports 7.
+            MsgBox("The adis16000 channel has been set to ( " & GetChannelNumber().ToString & " )" & vbCrLf & vbCrLf & _
                              "    Use the Set Channel Function in the Network Form to change the setting.", MsgBoxStyle.Exclamation)
             FormNetwork.dgUpdate()
         End If

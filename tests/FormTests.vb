@@ -204,13 +204,14 @@ Public Class FormTests
          .Once(Function() search.ButtonPause.Enabled, Sub() search.ButtonPause.PerformClick()) _
          .Once(Function() search.LabelSearching.Text = "Search paused.",
                Sub()
-                   rows.Add(row(1) & "|" & Read("TX_POWER_CTRL_16K").ToString("X4"))
-                   search.Close()
-               End Sub).Answer() _
+                   rows.Add(row(0) & "|" & row(1) & "|" & Read("TX_POWER_CTRL_16K").ToString("X4"))
+                   search.ButtonStart.PerformClick()
+               End Sub) _
+         .Once(Function() Equals("-->", search.DataGridView1.Item(0, 2).Value), Sub() search.Close()).Answer() _
          .Once(Function() True, Sub() Forms.FormNetwork.Close())
         d.Run(Sub() main.ButtonNetwork.PerformClick())
 
-        Assert.Equal({"0 1 2 3 na na na|Resume", "1 1 2 3 na na na|011F"}, rows)
-        Assert.StartsWith("The adis16000 channel has been set to ( 1 )", d.Messages.Single())
+        Assert.Equal({"0 1 2 3 na na na|Resume", "0 1 2 3 na na na|1 1 2 3 na na na|011F"}, rows)
+        Assert.StartsWith("The adis16000 channel has been set to ( 2 )", d.Messages.Single())
     End Sub
 End Class
