@@ -225,6 +225,8 @@ Public Class FormNetwork
             mf.Close()
         End Sub
         Sub show(ByVal mstr As String)
+            ' Each message shows the form again; taking the handler off first keeps just one.
+            RemoveHandler bt.Click, AddressOf Bt_Click
             AddHandler bt.Click, AddressOf Bt_Click
             mf.Icon = My.Resources.Analog
             mf.MaximizeBox = False

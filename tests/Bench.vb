@@ -86,9 +86,11 @@ bank 0x3C 0x3E 0x40 0x42 0x44 0x46 0x48
         Return String.Join(" ", Enumerable.Range(1, 6).Select(Function(z) Forms.FormNetwork.dg1.Item(1, z).Value))
     End Function
 
-    ''' <summary>Selects a sensor's row of FormNetwork's grid and clicks the button.</summary>
+    ''' <summary>Clicks a row of FormNetwork's grid (0: the caption row), then the button.</summary>
     Friend Sub ClickRow(ByVal row As Integer, ByVal button As Button)
-        Forms.FormNetwork.dg1.CurrentCell = Forms.FormNetwork.dg1.Item(1, row)
+        Dim grid As DataGridView = Forms.FormNetwork.dg1
+        grid.CurrentCell = grid.Item(1, row)
+        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(1, row)})
         button.PerformClick()
     End Sub
 End Module

@@ -121,6 +121,7 @@ Public Class FormTests
         Dim seen As New List(Of String)
         Dim d As New Dialogs
         d.Once(Function() net.Visible, Sub() net.ButtonAddSensor.PerformClick()).Answer() _
+         .Once(Function() True, Sub() ClickRow(0, net.ButtonAddSensor)).Answer() _
          .Once(Function() True, Sub() ClickRow(3, net.ButtonRemoveSensor)).Answer() _
          .Once(Function() True, Sub() ClickRow(3, net.ButtonAddSensor)).Answer() _
          .Once(Function() True, Sub() ClickRow(5, net.ButtonAddSensor)).Answer() _
@@ -135,7 +136,7 @@ Public Class FormTests
                End Sub)
         d.Run(Sub() main.ButtonNetwork.PerformClick())
 
-        Assert.Equal({"Sensor # ( 2 ) is already active.", "Sensor # ( 3 ) is Not on the Network.",
+        Assert.Equal({"Sensor # ( 2 ) is already active.", "Sensor # ( 1 ) is already active.", "Sensor # ( 3 ) is Not on the Network.",
                       "Sensor # ( 3 ) was added to the network", "Sensor # ( 5 ) was NOT added to the network"}, d.Messages)
         Assert.Equal({"Active Active Active Active na na", "na Active Active Active na na|1|256",
                       "na na Active Active na na|2|32768"}, seen)
