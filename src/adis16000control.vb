@@ -213,10 +213,10 @@ Public Class adis16000control
     Public Sub SensorAdd(ByVal sID As Integer) Implements iVIBEcontrol.SensorAdd
         Dim indx As Integer = 0
         Dim FM As New FormMessage
-        ' Unlike removal, the command is written before the address here.
-        DUT.WriteUnsigned(Reg("COMMAND_16K"), 1)
-        Threading.Thread.Sleep(1)
+        ' As for removal, the address is written before the command so the add applies to sID.
         DUT.WriteUnsigned(Reg("COMMAND_DATA_BUF"), sID)
+        Threading.Thread.Sleep(1)
+        DUT.WriteUnsigned(Reg("COMMAND_16K"), 1)
         FM.ShowMessage("Setting up sensor #" & sID.ToString & " on the " & " network.", 5)
         FM.Close()
         TestSensor(sID)
@@ -604,13 +604,13 @@ Public Class adis16000control
         ' Only real time and automatic FFT send a stop; other modes just set the cancel flag.
         If RecordMode = iVIBEcontrol.CapMode.realTimeDomain Then
             RealTimeStop()
-            Exit Function
+            Return True
         End If
         'This on for the FFT modes
         If RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then
-            AutomaticModeStopSelected()
-            Exit Function
+            Return AutomaticModeStopSelected()
         End If
+        Return True
     End Function
 
 
@@ -1016,9 +1016,8 @@ Public Class adis16000control
                 ' Setting the mode here also sets BufferWidth to 256 for later buffer reads.
                 RecordMode = iVIBEcontrol.CapMode.AutomaticFFT
 
-                ' Only the low 8 bits are written and scale 3 is 1 s per count, so 300 s becomes
-                ' 300 And 255 = 44 s.
-                DUT.WriteUnsigned(Reg("UPDT_INTERVAL"), onBrdTempIndex And &HFFS)
+                ' Scale 3 is 1 s per count, so 300 s is written as 300.
+                DUT.WriteUnsigned(Reg("UPDT_INTERVAL"), onBrdTempIndex)
                 DUT.WriteUnsigned(Reg("INTERVAL_SCL"), &H3S)
 
                 ' do an auto zero to set the mode

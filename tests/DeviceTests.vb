@@ -211,7 +211,7 @@ Public Class DeviceTests
         Assert.Equal(4, ctl.sensorSelected)
         For Each s As Integer In {1, 2, 4}
             ctl.sensorSelected = s
-            Assert.Equal({44UI, 3UI, 1UI}, {Read("UPDT_INTERVAL"), Read("INTERVAL_SCL"), Read("REC_CTRL1") And 3UI})
+            Assert.Equal({300UI, 3UI, 1UI}, {Read("UPDT_INTERVAL"), Read("INTERVAL_SCL"), Read("REC_CTRL1") And 3UI})
         Next
     End Sub
 
