@@ -263,8 +263,8 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         BFspi.DrActive = False
 
         drPin.Bit = 1
-        BFspi.ReadyPin = drPin
         drPin.Invert = True
+        BFspi.ReadyPin = drPin
 
         Select Case axisSelected
             Case iVIBEcontrol.axis.x
@@ -619,12 +619,12 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         Me.writeCommand("Record Mode Real Time")
         Select Case axisSelected
             Case iVIBEcontrol.axis.x
-                ' All three axes are stored in dataX.
+                ' Each axis is stored in its own array, as waitForRealTimeData does.
                 Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Me.Reg("X_BUF"), 116)
             Case iVIBEcontrol.axis.y
-                Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Me.Reg("Y_BUF"), 116)
+                Sensor(sensorSelected).dataY = Dut.ReadScaledValue(Me.Reg("Y_BUF"), 116)
             Case iVIBEcontrol.axis.z
-                Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Me.Reg("Z_BUF"), 116)
+                Sensor(sensorSelected).dataZ = Dut.ReadScaledValue(Me.Reg("Z_BUF"), 116)
         End Select
 
     End Sub
@@ -637,7 +637,7 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         cancelOpRegister.Address = &HE8
         Dut.WriteUnsigned(cancelOpRegister, &HE8US)
         Dut.WriteUnsigned(cancelOpRegister, &HE8US)
-
+        Return True
     End Function
 
     Public Sub RealTimeStop() Implements iVIBEcontrol.RealTimeStop
@@ -824,23 +824,24 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         Dim nSamples As Integer = 0
 
 
-        ' Real-time logging always writes 256 rows from dataX, whatever the axis, because
-        ' real-time samples are stored in dataX. dataX must hold at least 256 values.
+        ' Real-time logging writes one row for each sample of the selected axis: 116 after
+        ' RealTimeSamplingStart, 256 after waitForRealTimeData.
         If RecordMode = iVIBEcontrol.CapMode.realTimeDomain Then
-            'expect 256 samples
             xdata = 0
             ydata = 0
             zdata = 0
             nSamples = 0
-            While nSamples <= 255
-                Select Case axisSelected
-                    Case iVIBEcontrol.axis.x
-                        xdata = Sensor(sensorSelected).dataX(nSamples)
-                    Case iVIBEcontrol.axis.y
-                        xdata = Sensor(sensorSelected).dataX(nSamples)
-                    Case iVIBEcontrol.axis.z
-                        xdata = Sensor(sensorSelected).dataX(nSamples)
-                End Select
+            Dim rtData() As Double = Nothing
+            Select Case axisSelected
+                Case iVIBEcontrol.axis.x
+                    rtData = Sensor(sensorSelected).dataX
+                Case iVIBEcontrol.axis.y
+                    rtData = Sensor(sensorSelected).dataY
+                Case iVIBEcontrol.axis.z
+                    rtData = Sensor(sensorSelected).dataZ
+            End Select
+            While nSamples < rtData.Length
+                xdata = rtData(nSamples)
                 indx = nSamples + 1
                 retList.Add(indx.ToString & delim & xdata.ToString)
                 nSamples += 1

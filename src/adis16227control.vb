@@ -156,6 +156,8 @@ Public Class adis16227control : Inherits System.EventArgs
         Dut.WriteUnsigned(Reg("BUF_PNTR"), &H0) 'set first buffer location to read
         If axisSelected = iVIBEcontrol.axis.x Then
             Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("X_BUF"), 116)
+        ElseIf axisSelected = iVIBEcontrol.axis.z Then
+            Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("Z_BUF"), 116)
         Else
             Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("Y_BUF"), 116)
         End If
@@ -487,13 +489,14 @@ Public Class adis16227control : Inherits System.EventArgs
                 busyBit = (Dut.ReadUnsigned(Reg.Item("STATUS")) And &H80) / &H80
                 maxIts += 1
             Loop While (busyBit = 0) And (maxIts < 100)
-
+            CancelOp = (busyBit = 1)
 
             If RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then
                 writeCommand("Record start/stop")
             End If
         ElseIf RecordMode = iVIBEcontrol.CapMode.realTimeDomain Then
             writeCommand("Record start/stop")
+            CancelOp = True
         End If
 
     End Function
@@ -664,6 +667,7 @@ Public Class adis16227control : Inherits System.EventArgs
     Public Function GetDataLogText(ByVal delim As String) As List(Of String) Implements iVIBEcontrol.GetDataLogText
         Dim rxLst As New List(Of String)
         Dim regValue As UInt32
+        regValue = Dut.ReadUnsigned(Reg.Item("REC_INFO"))
         rxLst.Add("REC_INFO1" & delim & regValue.ToString)
         regValue = Dut.ReadUnsigned(Reg.Item("STATUS"))
         rxLst.Add("DIAG_STAT" & delim & regValue.ToString)

@@ -233,8 +233,8 @@ Public Class adis16228control
         Next
         BFspi.DrActive = False
         tmp2.Bit = 1
-        BFspi.ReadyPin = tmp2
         tmp2.Invert = True
+        BFspi.ReadyPin = tmp2
 
         Select Case axisSelected
             Case iVIBEcontrol.axis.x
@@ -527,9 +527,9 @@ Public Class adis16228control
         If axisSelected = iVIBEcontrol.axis.x Then
             Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("X_BUF"), 255S)
         ElseIf axisSelected = iVIBEcontrol.axis.y Then
-            Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("Y_BUF"), 255S)
+            Sensor(sensorSelected).dataY = Dut.ReadScaledValue(Reg("Y_BUF"), 255S)
         ElseIf axisSelected = iVIBEcontrol.axis.z Then
-            Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("Z_BUF"), 255S)
+            Sensor(sensorSelected).dataZ = Dut.ReadScaledValue(Reg("Z_BUF"), 255S)
         End If
     End Sub
     ''' <summary>
@@ -541,6 +541,7 @@ Public Class adis16228control
         cmdReg.Address = 232
         Dut.WriteUnsigned(cmdReg, 232)
         Dut.WriteUnsigned(cmdReg, 232)
+        Return True
     End Function
     Public Sub RealTimeStop() Implements iVIBEcontrol.RealTimeStop
     End Sub
@@ -680,7 +681,8 @@ Public Class adis16228control
         Return SampleRateOptions
     End Function
     ''' <summary>
-    ''' In real-time mode, writes 256 numbered rows, so dataX must hold at least 256 values.
+    ''' In real-time mode, writes a numbered row for each sample of the selected axis: 255 after
+    ''' RealTimeSamplingStart, 256 after waitForRealTimeData.
     ''' </summary>
     Public Function GetDataLogText(ByVal delim As String) As List(Of String) Implements iVIBEcontrol.GetDataLogText
         Dim value As UInt32 = &H0S
@@ -689,18 +691,18 @@ Public Class adis16228control
         Dim data As Integer = 0
         With Me
             If .RecordMode = iVIBEcontrol.CapMode.realTimeDomain Then
-                Dim dataval As Double = 0
-                For data = 0 To 255
-                    Select Case .axisSelected
-                        Case iVIBEcontrol.axis.x
-                            dataval = .Sensor(.sensorSelected).dataX(data)
-                        Case iVIBEcontrol.axis.y
-                            dataval = .Sensor(.sensorSelected).dataX(data)
-                        Case iVIBEcontrol.axis.z
-                            dataval = .Sensor(.sensorSelected).dataX(data)
-                    End Select
+                Dim dataval() As Double = Nothing
+                Select Case .axisSelected
+                    Case iVIBEcontrol.axis.x
+                        dataval = .Sensor(.sensorSelected).dataX
+                    Case iVIBEcontrol.axis.y
+                        dataval = .Sensor(.sensorSelected).dataY
+                    Case iVIBEcontrol.axis.z
+                        dataval = .Sensor(.sensorSelected).dataZ
+                End Select
+                For data = 0 To dataval.Length - 1
                     cnt = data + 1
-                    outString.Add(cnt.ToString & delim & dataval.ToString)
+                    outString.Add(cnt.ToString & delim & dataval(data).ToString)
                 Next
             Else
                 value = Dut.ReadUnsigned(Reg("REC_INFO1"))
