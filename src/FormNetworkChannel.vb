@@ -102,63 +102,62 @@ Public Class FormNetworkChannel
         ' register access throws partway.
         Busy = True
         Try
+        ' ------------------------------------------------------------------------------------
+        '           Loop through sensors and establish new channel size
+        ' ------------------------------------------------------------------------------------
+        Dim i As Int32
+        For i = 1 To 6
+            ' Sensors are numbered 1 to 6, and inactive slots are skipped.
+            If (DutCon.SensorsOnNetwork.IsActive(i)) Then
+                newText = "sensor " & i.ToString
 
-            ' ------------------------------------------------------------------------------------
-            '           Loop through sensors and establish new channel size
-            ' ------------------------------------------------------------------------------------
-            Dim i As Int32
-            For i = 1 To 6
-                ' Sensors are numbered 1 to 6, and inactive slots are skipped.
-                If (DutCon.SensorsOnNetwork.IsActive(i)) Then
-                    newText = "sensor " & i.ToString
+                DutCon.sensorSelected = i
+                ' ----- Set Sensor based on 229 Clock -----
+                Sleep(1)
+                writeChannel(channelNumber, "229")
+                Sleep(10)
+                Dut.WriteUnsigned(Reg.Item("COMMAND_S"), 64)
+                ' ---- Execute FLASH_UPDATE Function
+                Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 2)
+                ' ---- Wait for command execution to complete
+                Sleep(800)
+                Dut.WriteUnsigned(Reg.Item("COMMAND_S"), 128)
+                ' ---- Execute FLASH_UPDATE Function
+                Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 2)
+                ' ---- Wait for command execution to complete
+                Sleep(800)
+                Dut.WriteUnsigned(Reg.Item("COMMAND_DATA_BUF"), CUInt(i))
+                Sleep(10)
+                Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 256)
+                ' ---- Wait for command execution to complete
+                Sleep(1)
 
-                    DutCon.sensorSelected = i
-                    ' ----- Set Sensor based on 229 Clock -----
-                    Sleep(1)
-                    writeChannel(channelNumber, "229")
-                    Sleep(10)
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_S"), 64)
-                    ' ---- Execute FLASH_UPDATE Function
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 2)
-                    ' ---- Wait for command execution to complete
-                    Sleep(800)
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_S"), 128)
-                    ' ---- Execute FLASH_UPDATE Function
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 2)
-                    ' ---- Wait for command execution to complete
-                    Sleep(800)
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_DATA_BUF"), CUInt(i))
-                    Sleep(10)
-                    Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 256)
-                    ' ---- Wait for command execution to complete
-                    Sleep(1)
+                ' Reset the IRQ signal to clear the DDS model and start data generation
+                Dut.WriteUnsigned(Reg.Item("GPO_CTRL"), &H8)
+                ' Each reprogrammed sensor is marked inactive, and SensorDetectAll below rebuilds
+                ' the active list.
+                DutCon.SensorsOnNetwork.setNotActive(i)
+                Sleep(100)
+            End If
+        Next
 
-                    ' Reset the IRQ signal to clear the DDS model and start data generation
-                    Dut.WriteUnsigned(Reg.Item("GPO_CTRL"), &H8)
-                    ' Each reprogrammed sensor is marked inactive, and SensorDetectAll below rebuilds
-                    ' the active list.
-                    DutCon.SensorsOnNetwork.setNotActive(i)
-                    Sleep(100)
-                End If
-            Next
+        newText = "Base"
+        ' The base is changed only after every active sensor, so it stays on the old channel while
+        ' the sensors are written.
+        writeChannel(channelNumber, "16K")
 
-            newText = "Base"
-            ' The base is changed only after every active sensor, so it stays on the old channel while
-            ' the sensors are written.
-            writeChannel(channelNumber, "16K")
+        ' stop then start for each to ensure we get the marching binary
+        Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 64)
+        ' ---- Wait for command execution to complete
+        Sleep(500)
+        Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 128)
+        ' Wait for command execution to complete
+        Sleep(500)
 
-            ' stop then start for each to ensure we get the marching binary
-            Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 64)
-            ' ---- Wait for command execution to complete
-            Sleep(500)
-            Dut.WriteUnsigned(Reg.Item("COMMAND_16K"), 128)
-            ' Wait for command execution to complete
-            Sleep(500)
-
-            DutCon.SensorDetectAll()
-            FormNetwork.dgUpdate()
+        DutCon.SensorDetectAll()
+        FormNetwork.dgUpdate()
         Finally
-            Busy = False
+        Busy = False
         End Try
 
     End Sub

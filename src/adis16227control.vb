@@ -491,6 +491,7 @@ Public Class adis16227control : Inherits System.EventArgs
             Loop While (busyBit = 0) And (maxIts < 100)
             CancelOp = (busyBit = 1)
 
+
             If RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then
                 writeCommand("Record start/stop")
             End If
