@@ -43,7 +43,6 @@ Public Class FormNetwork
         DG_HeaderCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
         dg1.DefaultCellStyle = DG_HeaderCellStyle
         dg1.ColumnHeadersVisible = False
-        dg1.ColumnHeadersVisible = False
         dg1.RowHeadersVisible = False
         dg1.AllowUserToAddRows = False
         dg1.AllowUserToDeleteRows = False
@@ -172,7 +171,7 @@ Public Class FormNetwork
     ''' </summary>
     Private Sub disableUinput()
         ButtonAddSensor.Enabled = False
-        ButtonDetectAll.enabled = False
+        ButtonDetectAll.Enabled = False
         ButtonRemoveSensorPreserveID.Enabled = False
         ButtonRemoveSensor.Enabled = False
         ' Forces a repaint now, because the UI thread is blocked until the network call returns.
@@ -181,7 +180,7 @@ Public Class FormNetwork
     Private Sub enableUinput()
         LabelBusy.Hide()
         ButtonAddSensor.Enabled = True
-        ButtonDetectAll.enabled = True
+        ButtonDetectAll.Enabled = True
         ButtonRemoveSensorPreserveID.Enabled = True
         ButtonRemoveSensor.Enabled = True
         Me.Refresh()

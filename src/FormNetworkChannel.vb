@@ -197,7 +197,6 @@ Public Class FormNetworkChannel
         ' ----------------------------------------------------------
         '           Read TX_POWER_CTRL register
         ' ----------------------------------------------------------
-        txPwr = 0 : TXwrite = 0
 
         ' Keep the current value of txPwr
         txPwr = CUInt(Dut.ReadUnsigned(Reg(txPwrRegister)) And 31UL)

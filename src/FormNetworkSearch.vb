@@ -8,11 +8,11 @@ Public Class FormNetworkSearch
         DUTcommand = Dutcmd
         Me.Owner = FormNetwork
         LabelSearching.Visible = False
-        Dim b As String = "This process will search all channels (0 - 50) for sensors"
-        b = b & " which have been assigned an ID." & vbCrLf
-        b = b & "The process requires 15 minutes to complete." & vbCrLf & vbCrLf
-        b = b & "You can Pause the process when the pause button is enabled after each 12 sec. channel scan."
-        label1.Text = b
+        Dim msg As String = "This process will search all channels (0 - 50) for sensors"
+        msg = msg & " which have been assigned an ID." & vbCrLf
+        msg = msg & "The process requires 15 minutes to complete." & vbCrLf & vbCrLf
+        msg = msg & "You can Pause the process when the pause button is enabled after each 12 sec. channel scan."
+        label1.Text = msg
         ButtonPause.Enabled = False
         ButtonStart.Text = "Start"
         channelChanged = False
@@ -95,17 +95,17 @@ Public Class FormNetworkSearch
             MsgBox("ERROR, chanelNumber > 50; sub writeChannel", MsgBoxStyle.Critical)
             Exit Sub
         End If
-        Dim val1 As UInt32 = 0
-        Dim val2 As UInt32 = 0
+        Dim txPwr As UInt32 = 0
+        Dim TXwrite As UInt32 = 0
 
 
-        val1 = (Dut.ReadUnsigned(Reg("TX_POWER_CTRL_16K")) And &H1F)
+        txPwr = (Dut.ReadUnsigned(Reg("TX_POWER_CTRL_16K")) And &H1F)
         ' The channel goes into bits 8 and up and the low 5 bits of the current register are kept.
         ' For example, channel 12 with low bits &H0A gives &H0C0A.
-        val2 = CUInt(channelNum * 256.0) Or val1                 'radio factory modification to transmit channel number 5-1-2015
+        TXwrite = CUInt(channelNum * 256.0) Or txPwr                 'radio factory modification to transmit channel number 5-1-2015
         Threading.Thread.Sleep(10)
 
-        Dut.WriteUnsigned(Reg("TX_POWER_CTRL_16K"), val2)       'set TX channel number. updated- radio datalink Factory mod. 5-1-2015
+        Dut.WriteUnsigned(Reg("TX_POWER_CTRL_16K"), TXwrite)       'set TX channel number. updated- radio datalink Factory mod. 5-1-2015
         ' These two commands are written in this order, with a 500 ms wait after each, and closing
         ' stays blocked until both are done.
         Dut.WriteUnsigned(Reg("COMMAND_16K"), 64)
@@ -128,7 +128,7 @@ Public Class FormNetworkSearch
         End Try
         Return chanelNumber
     End Function
-    Private Sub ButtonCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonPause.Click
+    Private Sub ButtonPause_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonPause.Click
         SearchInProgress = False
         Me.Refresh()
     End Sub

@@ -62,7 +62,7 @@ Public Class gUtilities
                     ' The buffer size equals the resource length, so the whole image goes out in
                     ' one Write.
                     Dim sdramStream As New System.IO.FileStream(FirmwarePath, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite, sdramBuffer.Length, System.IO.FileOptions.None)
-                    sdramStream.Write(My.Resources.SDP_Firmware, 0, sdramBuffer.Length)
+                    sdramStream.Write(sdramBuffer, 0, sdramBuffer.Length)
                     sdramStream.Close()
                     ''Download to SDramCH3 (above 8MB)
                     Sdp.ProgramSDRAM(FirmwarePath, True)
@@ -107,7 +107,6 @@ Public Class gUtilities
     Public Class StatusClass
         Private _BFconnected As Boolean
         Private StatusGeneralCollection As New Collections.ObjectModel.Collection(Of ToolStripStatusLabel)
-        Private tsEnum As Collections.IEnumerator = StatusGeneralCollection.GetEnumerator
         Private StatusUSBCollection As New Collections.ObjectModel.Collection(Of ToolStripStatusLabel)
         Private CommButtonCollection As New Collections.ObjectModel.Collection(Of Button)
 
