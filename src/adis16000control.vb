@@ -166,9 +166,8 @@ Public Class adis16000control
     End Property
 #Region " InitializeDut(ByVal Spi As AdisApi.AdisBase)"
     Public Sub initializeDUT(ByVal prodNumber As Integer, ByRef Spi As AdisApi.iSensorSpi) Implements iVIBEcontrol.initializeDUT
-        Dim FM As New FormMessage
         Dim devID As UInt32 = DUT.ReadUnsigned(Reg("PROD_ID_16K"))
-        Dim upDate As UInt32 = 0
+        Dim sensorBits As UInt32 = 0
         If devID <> prodNumber Then
             MsgBox("" _
             + "The selected device number, " & (prodNumber).ToString & ", does not match" + vbCrLf _
@@ -186,12 +185,12 @@ Public Class adis16000control
         ' The network list is rebuilt from SCRATCH_D, so earlier active flags are dropped first.
         SensorsOnNetwork.ClearAllToNotActive()
 
-        upDate = DUT.ReadUnsigned(Reg("SCRATCH_D"))
-        If upDate >= 1 Then
+        sensorBits = DUT.ReadUnsigned(Reg("SCRATCH_D"))
+        If sensorBits >= 1 Then
             ' Bits 1 to 6 of SCRATCH_D mark sensors 1 to 6; bit 0 is not used. For example, &H0A
             ' marks sensors 1 and 3.
             For s As Integer = 6 To 1 Step -1
-                If (upDate And (2 ^ s)) > 0 Then
+                If (sensorBits And (2 ^ s)) > 0 Then
                     SensorsOnNetwork.setActive(s)
                     sensorSelected = s
                 End If
@@ -211,7 +210,6 @@ Public Class adis16000control
 
 #Region "sensor add,remove,test"
     Public Sub SensorAdd(ByVal sID As Integer) Implements iVIBEcontrol.SensorAdd
-        Dim indx As Integer = 0
         Dim FM As New FormMessage
         ' As for removal, the address is written before the command so the add applies to sID.
         DUT.WriteUnsigned(Reg("COMMAND_DATA_BUF"), sID)
@@ -330,16 +328,16 @@ Public Class adis16000control
 
 #Region " CapMode"
     Public Function AlarmStatusRead() As List(Of UInteger) Implements iVIBEcontrol.AlarmStatusRead
-        Dim f As UInteger = 0           'Flag
+        Dim x_status As UInteger = 0
         Dim y_status As UInteger = 0
         Dim lst As New List(Of UInteger)
 
-        f = DUT.ReadUnsigned(Reg("ALM_X_STAT"))
+        x_status = DUT.ReadUnsigned(Reg("ALM_X_STAT"))
         Threading.Thread.Sleep(1)
         y_status = DUT.ReadUnsigned(Reg("ALM_Y_STAT"))
 
         ' Order is X status, then Y status.
-        lst.Add(f)
+        lst.Add(x_status)
         lst.Add(y_status)
         Return lst
     End Function
@@ -359,7 +357,6 @@ Public Class adis16000control
         ' sample rate is bits 15-14 of Info1
         recInfo.sampleRateOpt = (Info1 And mask) / 2 ^ 14
 
-        mask = &H3000S
         'Range is bits 11 10 of Info1
         mask = &HC00S ' mask = 3 << 10
         Dim amp As Double
@@ -369,14 +366,12 @@ Public Class adis16000control
         If amp = 1 Then recInfo.RangeG = 10
         If amp = 2 Then recInfo.RangeG = 5
         If amp = 3 Then recInfo.RangeG = 1
-        mask = &H1FFS
         mask = &HFS
         recInfo.AvgCnt = ((Info2 And mask) / 2 ^ 0) ' bits 3-0 have the number of averages
         'Process averages into alarm frequency and sample rate
         Dim rates As Single = 2560 * 4
         ' Fmax is 10240 divided by 2 to the averaging count; a count of 2 gives 2560.
         recInfo.Fmax = rates / 2 ^ recInfo.AvgCnt
-        mask = &H3S
     End Sub
     Public Function AlarmsReadAll() As AlarmsClass.LsbValuesArray() Implements iVIBEcontrol.AlarmsReadAll
         Dim aLsbs(3) As AlarmsClass.LsbValuesArray
@@ -401,7 +396,6 @@ Public Class adis16000control
     Public Function AlarmsReadSRO(ByVal SROpt As Integer) As AlarmsClass.LsbValuesArray Implements iVIBEcontrol.AlarmsReadSRO
         Dim alarmPointer As UInt32 = 0
         Dim pointerLSB As UInt32 = 0
-        Dim tempF As UInt32 = 0
         Dim aLsb As New AlarmsClass.LsbValuesArray
 
         'The 16k has 6 board addresses 1-6, does not have an vibration on board
@@ -416,9 +410,8 @@ Public Class adis16000control
             Threading.Thread.Sleep(1)
             DUT.WriteUnsigned(Reg("COMMAND_S"), &H4000S)  'Write to the alarm register
             Threading.Thread.Sleep(10)
-            tempF = DUT.ReadUnsigned(Reg("ALM_F_LOW"))
             ' Values are stored at indexes 1 to 6 by sensor address; index 0 is not filled here.
-            aLsb.frequencyLow(pointerLSB) = tempF
+            aLsb.frequencyLow(pointerLSB) = DUT.ReadUnsigned(Reg("ALM_F_LOW"))
             aLsb.frequencyHigh(pointerLSB) = DUT.ReadUnsigned(Reg("ALM_F_HIGH"))
             aLsb.X1(pointerLSB) = DUT.ReadUnsigned(Reg("ALM_X_MAG1"))
             aLsb.X2(pointerLSB) = DUT.ReadUnsigned(Reg("ALM_X_MAG2"))
@@ -436,7 +429,6 @@ Public Class adis16000control
     ''' pointer slots are written before the flash, which uses the selected sensor.
     ''' </summary>
     Sub AlarmsWrite(ByVal aLsbs() As AlarmsClass.LsbValuesArray) Implements iVIBEcontrol.AlarmsWrite
-        Dim alarmPtr(3) As AlarmsClass.LsbValuesArray
         Dim pointer As UInt32 = 0
         Dim onBrd As Integer = 0
         Dim SRO As Integer = 0
@@ -496,10 +488,7 @@ Public Class adis16000control
     ''' are returned in a array of doubles.</returns>
     ''' <remarks></remarks>
     Public Overridable Function readSelectedAxis(ByVal reglist As IEnumerable(Of RegMapClasses.RegClass), ByVal nSamples As UInt32) As Double() Implements iVIBEcontrol.readSelectedAxis
-        Dim EUs(-1) As Double
-
-        EUs = DUT.ReadScaledValue(reglist, nSamples) 'read the DUT for vabs(t).
-        Return EUs
+        Return DUT.ReadScaledValue(reglist, nSamples) 'read the DUT for vabs(t).
 
     End Function
     Public Sub RecordControl_Read() Implements iVIBEcontrol.RecordControl_Read
@@ -521,7 +510,6 @@ Public Class adis16000control
             Return _recordMode
         End Get
         Set(ByVal value As iVIBEcontrol.CapMode)
-            Dim sID As Integer = sensorSelected
             ' The cached mode is updated before the device write, so it changes even if the write
             ' throws.
             _recordMode = value
@@ -587,7 +575,7 @@ Public Class adis16000control
             'Set Scale to &H1S
             DUT.WriteUnsigned(Reg("INTERVAL_SCL"), &H1S)
             Threading.Thread.Sleep(1)
-            'Set Interval to 400
+            'Set Interval to 4000
             DUT.WriteUnsigned(Reg("UPDT_INTERVAL"), 400 * 10)
             Threading.Thread.Sleep(1)
         End If
@@ -618,10 +606,9 @@ Public Class adis16000control
     ''' Stops only the currently selected sensor and clears its update flag.
     ''' </summary>
     Public Function AutomaticModeStopSelected() As Boolean Implements iVIBEcontrol.AutomaticModeStopSelected
-        Dim RTN As Boolean = True
         DUT.WriteUnsigned(Reg("COMMAND_S"), &H800S)
         DUT.WriteUnsigned(Reg("UPDT_FLAG"), 0S)
-        Return RTN
+        Return True
     End Function
 
     Public Function AutomaticModeStopAll() As Boolean Implements iVIBEcontrol.AutomaticModeStopAll
@@ -726,8 +713,7 @@ Public Class adis16000control
 
     Private Sub ReadScaledBufferData(ByVal sID As Integer)
 
-        Dim RawData(255) As Double
-        Dim timeNow As TimeSpan = Now.TimeOfDay
+        Dim RawData() As Double
         sensorSelected = sID
 
 
@@ -879,7 +865,6 @@ Public Class adis16000control
         gp.configOutput(2)
         Dim gpIO As New adisInterface.gpioBit(gp, 2)
         gpIO.configInput()
-        Dim cntr As Integer = 0
 
         Dim gotData As Boolean = False
         ' A cancel raised before this call is discarded here. After that, only a pin change or
@@ -889,11 +874,9 @@ Public Class adis16000control
         ' means a full high-low-high sequence was seen.
         Do
             If userCancel = False Then gotData = gpIO.Read() 'wait while the GpioBit_Out is High
-            cntr += 1
         Loop While gotData = True And userCancel = False
         Do While gotData = False And userCancel = False
             If userCancel = False Then gotData = gpIO.Read() 'wait for the GpioBit_Out to go High
-            cntr += 1
         Loop
 
         RTN = gotData
@@ -912,8 +895,6 @@ Public Class adis16000control
         Dim gpIO As New adisInterface.gpioBit(gp, 2)
         gpIO.configInput()
 
-        Dim cntr As Integer = 0
-
         Dim goodData As Boolean = False
         userCancel = False
 
@@ -921,7 +902,6 @@ Public Class adis16000control
             ' Only the high level is waited for; a pin already high returns at once, before the
             ' 170 ms delay.
             goodData = gpIO.Read() 'with gotData=True check that the GpioBit_Out is High
-            cntr += 1
         Loop Until goodData = True Or userCancel = True
 
         Threading.Thread.Sleep(170) 'Give a long enough delay for the interrupt pulse to be cleared to avoid interrupt from this data both qeueuing up in form and in DUT the  (user clicks the run button a little to fast.
@@ -942,19 +922,16 @@ Public Class adis16000control
         gp.configOutput(2)
         Dim gpIO As New adisInterface.gpioBit(gp, 2)
         gpIO.configInput()
-        Dim cntr As Integer = 0
 
         Dim gotData As Boolean = False
         userCancel = False
         'wait while the GpioBit_Out is High
         Do
             gotData = gpIO.Read()
-            cntr += 1
         Loop While gotData = True And userCancel = False
         Do While gotData = False And userCancel = False
             ' this is a real wait while the GpioBit_Out pin is low.
             gotData = gpIO.Read()
-            cntr += 1
         Loop
 
         ' Unlike waitForGPIO, a cancel does not force False; the last pin level read is returned.
@@ -995,20 +972,12 @@ Public Class adis16000control
                 SensorsOnNetwork.setNewData(sID - 7)
             End If
         Next
-        SensorsOnNetwork.hasNewData(1)
-        SensorsOnNetwork.hasNewData(2)
-        SensorsOnNetwork.hasNewData(3)
-        SensorsOnNetwork.hasNewData(4)
-        SensorsOnNetwork.hasNewData(5)
-        SensorsOnNetwork.hasNewData(6)
 
     End Sub
 #End Region
 
     Public Sub PeriodicModeSet(ByVal upDateSec As Integer) Implements iVIBEcontrol.PeriodicModeSet
         Dim sID As Integer = sensorSelected
-        Dim onBrdTempIndex As Integer = 0
-        onBrdTempIndex = upDateSec
 
         For i = 1 To 6
             If SensorsOnNetwork.IsActive(i) Then
@@ -1017,7 +986,7 @@ Public Class adis16000control
                 RecordMode = iVIBEcontrol.CapMode.AutomaticFFT
 
                 ' Scale 3 is 1 s per count, so 300 s is written as 300.
-                DUT.WriteUnsigned(Reg("UPDT_INTERVAL"), onBrdTempIndex)
+                DUT.WriteUnsigned(Reg("UPDT_INTERVAL"), upDateSec)
                 DUT.WriteUnsigned(Reg("INTERVAL_SCL"), &H3S)
 
                 ' do an auto zero to set the mode
@@ -1084,19 +1053,19 @@ Public Class adis16000control
         Dim num As UInt32
         Dim realTimeSamps As Integer = 0
         Dim sampnum As Integer = 0
-        Dim xAxis As String
+        Dim axisValue As String
 
         ' Real time export writes 116 rows of the selected axis only, numbered from 1, with no
         ' header rows.
         If (RecordMode = iVIBEcontrol.CapMode.realTimeDomain) Then 'write the Circular buffer to file .csv file
             For s As Integer = 0 To 115
                 If axisSelected = iVIBEcontrol.axis.x Then
-                    xAxis = Sensor(sensorSelected).dataX(s).ToString
+                    axisValue = Sensor(sensorSelected).dataX(s).ToString
                 Else
-                    xAxis = Sensor(sensorSelected).dataY(s).ToString
+                    axisValue = Sensor(sensorSelected).dataY(s).ToString
                 End If
                 realTimeSamps = s + 1
-                dataBuf.Add(realTimeSamps.ToString + delim + xAxis.ToString)
+                dataBuf.Add(realTimeSamps.ToString + delim + axisValue)
             Next
             Return dataBuf
         End If
@@ -1155,8 +1124,7 @@ Public Class adis16000control
         Return tempD / 100
     End Function
     Public Overridable Function ProductNumberGet() As Integer Implements iVIBEcontrol.ProductNumberGet
-        Dim temp As Integer = DUT.ReadUnsigned(Reg("PROD_ID_16K"))
-        Return temp
+        Return DUT.ReadUnsigned(Reg("PROD_ID_16K"))
     End Function
 
     ''' <summary>
@@ -1204,7 +1172,6 @@ Public Class adis16000control
             c = cmdCollection.Item(cmdKey)
             Dim r As RegMapClasses.RegClass = Reg.Item(c.RegLabel)
 
-            Dim intD As Integer = c.Delay
             DUT.WriteCommand(r, c)
             'After writing the command to the device, write the command register to select the sensor.
             DUT.WriteUnsigned(Reg("COMMAND_16K"), 2)
