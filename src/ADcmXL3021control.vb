@@ -74,7 +74,6 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         End Get
         Set(ByVal Value As Boolean)
             _userCancel = Value
-            Dim dum As Boolean = userCancel
         End Set
     End Property
 
@@ -392,7 +391,6 @@ Public Class ADcmXL3021control  'iVIBEcontrol
 
         Dim pntr As UInt32 = 0
         Dim alarmSlot As UInt32 = 0
-        Dim test As UInt32 = 0
 
         AlarmsReadSRO = New AlarmsClass.LsbValuesArray
 
@@ -404,10 +402,8 @@ Public Class ADcmXL3021control  'iVIBEcontrol
             ' The pointer is written first, then COMMAND is written so the slot's stored values
             ' can be read back. The following read acts as the wait for that write.
             Dut.WriteUnsigned(Me.Reg("COMMAND"), 16384UI)
-            test = Dut.ReadUnsigned(Me.Reg("ALM_F_LOW"))      'force a wait for write to complete
-
             ' Slots are stored at indexes 1..6; index 0 of each array is not filled.
-            AlarmsReadSRO.frequencyLow(alarmSlot) = test
+            AlarmsReadSRO.frequencyLow(alarmSlot) = Dut.ReadUnsigned(Me.Reg("ALM_F_LOW"))      'force a wait for write to complete
             AlarmsReadSRO.frequencyHigh(alarmSlot) = Dut.ReadUnsigned(Me.Reg("ALM_F_HIGH"))
             AlarmsReadSRO.X1(alarmSlot) = Dut.ReadUnsigned(Me.Reg("ALM_X_MAG1"))
             AlarmsReadSRO.X2(alarmSlot) = Dut.ReadUnsigned(Me.Reg("ALM_X_MAG2"))
@@ -473,33 +469,30 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         Dim masked As Double = &HC000  'b14:15 only
         recInfo.sampleRateOpt = ((Info1 And masked) / &H4000)   '[0..3]
 
-        masked = &H3000 'b12:13
         masked = &HC00  'b10:11, [0..3] cases for scale  
-        Dim rangeCalcTemp As Double = (CLng(Info1) And masked) / &H400
+        Dim rangeCode As Double = (CLng(Info1) And masked) / &H400
 
         ' A two-bit code is always 0..3, so one of these branches always sets RangeG.
-        If rangeCalcTemp = 0 Then
+        If rangeCode = 0 Then
             recInfo.RangeG = 1
 
-        ElseIf rangeCalcTemp = 1 Then
+        ElseIf rangeCode = 1 Then
             recInfo.RangeG = 5
 
-        ElseIf rangeCalcTemp = 2 Then
+        ElseIf rangeCode = 2 Then
             recInfo.RangeG = 10
 
-        ElseIf rangeCalcTemp = 3 Then
+        ElseIf rangeCode = 3 Then
             recInfo.RangeG = 20
         End If
 
         ' fmax = 10240 / (2^AVG_CNT)
-        masked = &H1FF
         masked = &HF
         ' AVG_CNT is the low four bits of REC_INFO2, and Fmax = 10240 / 2^AvgCnt. For example,
         ' AvgCnt 3 gives 1280.
         recInfo.AvgCnt = (CLng(Info2) And masked) / 1
         Dim divisor_f As Single = &H2800
         recInfo.Fmax = divisor_f / (2 ^ recInfo.AvgCnt)
-        masked = &H3
 
     End Sub
 
@@ -529,10 +522,7 @@ Public Class ADcmXL3021control  'iVIBEcontrol
 
 
     Public Overridable Function readSelectedAxis(ByVal reglist As IEnumerable(Of RegClass), ByVal nSamples As UInt32) As Double() Implements iVIBEcontrol.readSelectedAxis
-        Dim rdTemp(-1) As Double
-
-        rdTemp = Dut.ReadScaledValue(reglist, nSamples)
-        Return rdTemp
+        Return Dut.ReadScaledValue(reglist, nSamples)
 
     End Function
 
@@ -677,13 +667,13 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         Spi.SclkFrequency = 2000000
         Spi.StallCycles = 50
 
-        Dim masked As UInt16    '13
+        Dim regWord As UInt16    '13
 
         'DIO1 on (b0), DCMrdy on (b2), DIO2 active-low (b3)
 
-        masked = 13US
+        regWord = 13US
 
-        Dut.WriteUnsigned(Me.Reg("DIO_CTRL"), masked)
+        Dut.WriteUnsigned(Me.Reg("DIO_CTRL"), regWord)
 
         Me.SensorsOnNetwork.setActive(1)
 
@@ -961,18 +951,18 @@ Public Class ADcmXL3021control  'iVIBEcontrol
         ' Read-modify-write: only bits 0..2 of MSC_CTRL are replaced. Bit 2 is enable, bit 1 is
         ' polarity and bit 0 is dio - 1. For example, dio 2 with enable and polarity set sets the
         ' low bits to 7.
-        Dim DIO_CTRL As UInt32 = Me.Dut.ReadUnsigned(Me.Reg("MSC_CTRL")) And Not &H7US
+        Dim ctrlReg As UInt32 = Me.Dut.ReadUnsigned(Me.Reg("MSC_CTRL")) And Not &H7US
 
         If (Enable) Then
-            DIO_CTRL = DIO_CTRL Or &H4US
+            ctrlReg = ctrlReg Or &H4US
         End If
 
         If (Polarity) Then
-            DIO_CTRL = DIO_CTRL Or &H2US
+            ctrlReg = ctrlReg Or &H2US
         End If
 
-        DIO_CTRL = DIO_CTRL Or CType((dio - 1), UInt32)
-        Me.Dut.WriteUnsigned(Me.Reg("MSC_CTRL"), DIO_CTRL)
+        ctrlReg = ctrlReg Or CType((dio - 1), UInt32)
+        Me.Dut.WriteUnsigned(Me.Reg("MSC_CTRL"), ctrlReg)
 
     End Sub
 
@@ -993,10 +983,9 @@ Public Class ADcmXL3021control  'iVIBEcontrol
             ' caller.
             userCommand = cmdCollection(cmdKey)
             '
-            Dim Reg As RegClass = Me.Reg(userCommand.RegLabel)
-            Dim DLY As Integer = userCommand.Delay
+            Dim cmdReg As RegClass = Me.Reg(userCommand.RegLabel)
             '
-            Dut.WriteCommand(Reg, userCommand)
+            Dut.WriteCommand(cmdReg, userCommand)
             '
         Catch ex As Exception
             Dim msg As String = vbNewLine & "writeCommand (" & cmdKey & ") was not executed."
@@ -1006,12 +995,10 @@ Public Class ADcmXL3021control  'iVIBEcontrol
 
     Public Function waitForDR() As Boolean Implements iVIBEcontrol.waitForDR
         'Waits until the Status register read contains bit 7 clear and then set
-        Dim i As Integer
         Dim flagDR As Boolean
 
         ' userCancel is cleared at the start, so a cancel issued before this call is lost. The
         ' method returns True even when cancelled.
-        i = 0
         flagDR = True
         userCancel = False
 
@@ -1022,7 +1009,6 @@ Public Class ADcmXL3021control  'iVIBEcontrol
             If (Dut.ReadUnsigned(Reg("STATUS")) And &H80US) / &H80 = 0 Then
                 flagDR = False
             End If
-            i += 1
             Thread.Sleep(1)
         End While
 
@@ -1033,7 +1019,6 @@ Public Class ADcmXL3021control  'iVIBEcontrol
                 flagDR = False
             End If
 
-            i += 1
             Thread.Sleep(1)
         End While
 
@@ -1042,10 +1027,7 @@ Public Class ADcmXL3021control  'iVIBEcontrol
     Public Function waitForDRstatusLevel() As Boolean Implements iVIBEcontrol.waitForDRstatusLevel
         'Waits until the Status register read contains bit 7 set
 
-        Dim i As Integer
         Dim flagDR As Boolean
-
-        i = 0
 
         flagDR = True
         ' This loop does not clear userCancel and has no sleep between reads, so an earlier cancel
@@ -1054,7 +1036,6 @@ Public Class ADcmXL3021control  'iVIBEcontrol
             If (Dut.ReadUnsigned(Reg("STATUS")) And &H80US) / &H80 = 1 Then
                 flagDR = False
             End If
-            i += 1
         End While
         Return True
     End Function
