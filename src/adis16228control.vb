@@ -210,11 +210,11 @@ Public Class adis16228control
         Dim data(1) As Double
         Dim i% = 0
         ioPin.Read()
-        Dim tmp2 As AdisApi.PinObject = BFspi.ReadyPin
+        Dim drPin As AdisApi.PinObject = BFspi.ReadyPin
 
-        tmp2.Bit = 1
-        tmp2.Invert = False
-        BFspi.ReadyPin = tmp2
+        drPin.Bit = 1
+        drPin.Invert = False
+        BFspi.ReadyPin = drPin
         BFspi.DrPolarity = False
         BFspi.DrActive = True
         Reg("X_BUF").IsTwosComp = True
@@ -232,9 +232,9 @@ Public Class adis16228control
             tmp(i) = data(0)
         Next
         BFspi.DrActive = False
-        tmp2.Bit = 1
-        tmp2.Invert = True
-        BFspi.ReadyPin = tmp2
+        drPin.Bit = 1
+        drPin.Invert = True
+        BFspi.ReadyPin = drPin
 
         Select Case axisSelected
             Case iVIBEcontrol.axis.x
@@ -328,29 +328,27 @@ Public Class adis16228control
     ''' For example, SROpt 2 and record 3 give &amp;H203 = 515.
     ''' </summary>
     Public Function AlarmsReadSRO(ByVal SROpt As Integer) As AlarmsClass.LsbValuesArray
-        Dim regCntnt As UInt32 = 0
-        Dim SRO As UInt32 = 0
-        Dim temp As UInt32 = 0
+        Dim pntr As UInt32 = 0
+        Dim alarmSlot As UInt32 = 0
         Dim a As New AlarmsClass.LsbValuesArray
-        SRO = 1
+        alarmSlot = 1
         Do
-            regCntnt = (SROpt * 256) Or SRO
-            Dut.WriteUnsigned(Reg("ALM_PNTR"), regCntnt)
+            pntr = (SROpt * 256) Or alarmSlot
+            Dut.WriteUnsigned(Reg("ALM_PNTR"), pntr)
             ' The command write comes after the pointer write and before the reads. Keep that
             ' order for every record.
             Dut.WriteUnsigned(Reg("COMMAND"), &H4000)
-            temp = Dut.ReadUnsigned(Reg("ALM_F_LOW"))
             ' Index 0 of each array is never written here. The arrays must allow index 6.
-            a.frequencyLow(SRO) = temp
-            a.frequencyHigh(SRO) = Dut.ReadUnsigned(Reg("ALM_F_HIGH"))
-            a.X1(SRO) = Dut.ReadUnsigned(Reg("ALM_X_MAG1"))
-            a.X2(SRO) = Dut.ReadUnsigned(Reg("ALM_X_MAG2"))
-            a.Y1(SRO) = Dut.ReadUnsigned(Reg("ALM_Y_MAG1"))
-            a.Y2(SRO) = Dut.ReadUnsigned(Reg("ALM_Y_MAG2"))
-            a.Z1(SRO) = Dut.ReadUnsigned(Reg("ALM_Z_MAG1"))
-            a.Z2(SRO) = Dut.ReadUnsigned(Reg("ALM_Z_MAG2"))
-            SRO = SRO + 1S
-        Loop While SRO <= 6
+            a.frequencyLow(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_F_LOW"))
+            a.frequencyHigh(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_F_HIGH"))
+            a.X1(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_X_MAG1"))
+            a.X2(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_X_MAG2"))
+            a.Y1(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_Y_MAG1"))
+            a.Y2(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_Y_MAG2"))
+            a.Z1(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_Z_MAG1"))
+            a.Z2(alarmSlot) = Dut.ReadUnsigned(Reg("ALM_Z_MAG2"))
+            alarmSlot = alarmSlot + 1S
+        Loop While alarmSlot <= 6
         Return a
     End Function
     ''' <summary>
@@ -358,24 +356,23 @@ Public Class adis16228control
     ''' each of the 24 records, the call blocks for at least 700 ms.
     ''' </summary>
     Public Overridable Sub AlarmsWrite(ByVal aLsbs() As AlarmsClass.LsbValuesArray)
-        Dim a(3) As AlarmsClass.LsbValuesArray
-        Dim regCntnt As UInt32
-        Dim SRO As Integer = 0
-        Dim Pntr As Integer = 0
+        Dim pntr As UInt32
+        Dim alarmSlot As Integer = 0
+        Dim sro As Integer = 0
         Dut.WriteUnsigned(Reg("COMMAND"), 512)
         System.Threading.Thread.Sleep(220)
-        For Pntr = 0 To 3
-            For SRO = 1 To 6
-                regCntnt = (Pntr * 256) Or SRO
-                Dut.WriteUnsigned(Reg("ALM_PNTR"), regCntnt)
-                Dut.WriteUnsigned(Reg("ALM_F_LOW"), aLsbs(Pntr).frequencyLow(SRO))
-                Dut.WriteUnsigned(Reg("ALM_F_HIGH"), aLsbs(Pntr).frequencyHigh(SRO))
-                Dut.WriteUnsigned(Reg("ALM_X_MAG1"), aLsbs(Pntr).X1(SRO))
-                Dut.WriteUnsigned(Reg("ALM_X_MAG2"), aLsbs(Pntr).X2(SRO))
-                Dut.WriteUnsigned(Reg("ALM_Y_MAG1"), aLsbs(Pntr).Y1(SRO))
-                Dut.WriteUnsigned(Reg("ALM_Y_MAG2"), aLsbs(Pntr).Y2(SRO))
-                Dut.WriteUnsigned(Reg("ALM_Z_MAG1"), aLsbs(Pntr).Z1(SRO))
-                Dut.WriteUnsigned(Reg("ALM_Z_MAG2"), aLsbs(Pntr).Z2(SRO))
+        For sro = 0 To 3
+            For alarmSlot = 1 To 6
+                pntr = (sro * 256) Or alarmSlot
+                Dut.WriteUnsigned(Reg("ALM_PNTR"), pntr)
+                Dut.WriteUnsigned(Reg("ALM_F_LOW"), aLsbs(sro).frequencyLow(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_F_HIGH"), aLsbs(sro).frequencyHigh(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_X_MAG1"), aLsbs(sro).X1(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_X_MAG2"), aLsbs(sro).X2(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_Y_MAG1"), aLsbs(sro).Y1(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_Y_MAG2"), aLsbs(sro).Y2(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_Z_MAG1"), aLsbs(sro).Z1(alarmSlot))
+                Dut.WriteUnsigned(Reg("ALM_Z_MAG2"), aLsbs(sro).Z2(alarmSlot))
                 ' Each record is followed by this command and a 20 ms wait before the pointer
                 ' moves on.
                 Dut.WriteUnsigned(Reg("COMMAND"), &H1000)
@@ -384,11 +381,11 @@ Public Class adis16228control
         Next
     End Sub
     Public Sub RecInfo_Read()
-        Dim a As uint32
-        Dim b As uint32
-        a = Dut.ReadUnsigned(Reg("REC_INFO1"))
-        b = Dut.ReadUnsigned(reg("REC_INFO2"))
-        RecInfo_Decode(a, b)
+        Dim info1 As UInt32
+        Dim info2 As UInt32
+        info1 = Dut.ReadUnsigned(Reg("REC_INFO1"))
+        info2 = Dut.ReadUnsigned(Reg("REC_INFO2"))
+        RecInfo_Decode(info1, info2)
     End Sub
     ''' <summary>
     ''' REC_INFO1 bits 15:14 give sampleRateOpt and bits 11:10 give the range code, where 0..3 maps
@@ -397,15 +394,14 @@ Public Class adis16228control
     ''' </summary>
     Public Sub RecInfo_Decode(ByVal Info1 As UInt32, ByVal Info2 As UInt32)
         Dim mask As Double = &HC000
-        Dim a As Double
+        Dim rangeCode As Double
         Dim Info1_temp As Double = Info1
         Dim Info2_temp As Double = Info2
         With Me
             recInfo.sampleRateOpt = (Info1_temp And mask) / (2 ^ (14))
-            mask = &H3000
             mask = &HC00
-            a = (Info1_temp And mask) / (2 ^ (10))
-            Select Case a
+            rangeCode = (Info1_temp And mask) / (2 ^ (10))
+            Select Case rangeCode
                 Case 0
                     recInfo.RangeG = 1
                 Case 1
@@ -415,14 +411,12 @@ Public Class adis16228control
                 Case 3
                     recInfo.RangeG = 20
             End Select
-            mask = &H1FF
             mask = &HF
             ' The low four bits of REC_INFO2 give AvgCnt 0..15. Fmax is 10240 / 2^AvgCnt, so
             ' AvgCnt 2 gives 2560.
             recInfo.AvgCnt = (Info2_temp And mask) / (2 ^ (0))
-            Dim b As Single = CSng(&H2800)
-            recInfo.Fmax = CSng(b / (2 ^ .recInfo.AvgCnt))
-            mask = &H3
+            Dim divisor_f As Single = &H2800
+            recInfo.Fmax = CSng(divisor_f / (2 ^ .recInfo.AvgCnt))
         End With
 
     End Sub
@@ -447,12 +441,10 @@ Public Class adis16228control
     End Function
 
     ''' <summary>
-    ''' Returns whatever ReadScaledValue returns. The empty array is only an initial value.
+    ''' Returns whatever ReadScaledValue returns.
     ''' </summary>
     Public Overridable Function readSelectedAxis(ByVal reglist As System.Collections.Generic.IEnumerable(Of RegMapClasses.RegClass), ByVal nSamples As UInteger) As Double() Implements iVIBEcontrol.readSelectedAxis
-        Dim rtdata As Double() = New Double(-1) {}
-        rtdata = Dut.ReadScaledValue(reglist, nSamples)
-        Return rtdata
+        Return Dut.ReadScaledValue(reglist, nSamples)
     End Function
 
     ''' <summary>
@@ -553,7 +545,7 @@ Public Class adis16228control
     ''' run.
     ''' </summary>
     Public Sub initializeDUT(ByVal prodNumber As Integer, ByRef Spi As AdisApi.iSensorSpi)
-        Dim tempData As UInt16 = 0
+        Dim regWord As UInt16 = 0
         Dim DUTpNo As UInt32 = 0          'This variable holds the response recieved for the product number
         DUTpNo = Dut.ReadUnsigned(Reg("PROD_ID"))
         If DUTpNo <> prodNumber Then
@@ -572,8 +564,8 @@ Public Class adis16228control
         Spi.SclkFrequency = 2400000
         Spi.StallCycles = 50
 
-        tempData = &HD
-        Dut.WriteUnsigned(Reg("DIO_CTRL"), CType(tempData, uint32))
+        regWord = &HD
+        Dut.WriteUnsigned(Reg("DIO_CTRL"), regWord)
 
         SensorsOnNetwork.setActive(1)
 
@@ -605,39 +597,39 @@ Public Class adis16228control
     ''' value by 8, so 16.0 becomes 2.0.
     ''' </summary>
     Public Sub ReadBuffers() Implements iVIBEcontrol.ReadBuffers
-        Dim rangeG As Double = 1
-        Dim fontx As Boolean = True
-        If RecordMode = iVIBEcontrol.CapMode.manualFFT Or RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then fontx = False
-        Reg("X_BUF").IsTwosComp = fontx
-        Reg("Y_BUF").IsTwosComp = fontx
-        Reg("Z_BUF").IsTwosComp = fontx
+        Dim divisor As Double = 1
+        Dim twosComp As Boolean = True
+        If RecordMode = iVIBEcontrol.CapMode.manualFFT Or RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then twosComp = False
+        Reg("X_BUF").IsTwosComp = twosComp
+        Reg("Y_BUF").IsTwosComp = twosComp
+        Reg("Z_BUF").IsTwosComp = twosComp
         Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg("X_BUF"), BufferWidth)
         Sensor(sensorSelected).dataY = Dut.ReadScaledValue(Reg("Y_BUF"), BufferWidth)
         Sensor(sensorSelected).dataZ = Dut.ReadScaledValue(Reg("Z_BUF"), BufferWidth)
         RecInfo_Read()
         Select Case recInfo.RangeG
             Case 1
-                rangeG = 20
+                divisor = 20
             Case 5
-                rangeG = 4
+                divisor = 4
             Case 10
-                rangeG = 2
+                divisor = 2
             Case 20
-                rangeG = 1
+                divisor = 1
             ' An unknown range only shows a message. The divisor stays 1, or 2 in FFT modes, and
             ' scaling still runs.
             Case Else
                 MsgBox("unknown Rec_Ctrl1 code")
         End Select
-        If fontx = False Then
-            rangeG = 2 * rangeG
+        If twosComp = False Then
+            divisor = 2 * divisor
         End If
         ' Each axis array must hold at least BufferWidth values, which RecordMode sets to 256, 512
         ' or 1.
         For i = 0 To BufferWidth - 1
-            Sensor(sensorSelected).dataX(i) = CDbl(Sensor(sensorSelected).dataX(i) / rangeG)
-            Sensor(sensorSelected).dataY(i) = CDbl(Sensor(sensorSelected).dataY(i) / rangeG)
-            Sensor(sensorSelected).dataZ(i) = CDbl(Sensor(sensorSelected).dataZ(i) / rangeG)
+            Sensor(sensorSelected).dataX(i) = Sensor(sensorSelected).dataX(i) / divisor
+            Sensor(sensorSelected).dataY(i) = Sensor(sensorSelected).dataY(i) / divisor
+            Sensor(sensorSelected).dataZ(i) = Sensor(sensorSelected).dataZ(i) / divisor
         Next
         ' The flags end as two's complement whatever the mode, so later reads that depend on them
         ' must set them again.
@@ -670,15 +662,15 @@ Public Class adis16228control
     ''' </summary>
     Public Overridable Function SampleRateGet(Optional ByVal externalFrequency As Double = Nothing) As Double Implements iVIBEcontrol.SampleRateGet
         Dim srt As Double
-        Dim SampleRateOptions As Double
+        Dim sampleRate As Double
         If externalFrequency > 0 Then 'The external frequency is non zero, use it
-            SampleRateOptions = externalFrequency
-            Return SampleRateOptions
+            sampleRate = externalFrequency
+            Return sampleRate
         End If
         srt = (Dut.ReadUnsigned(Reg("SMPL_PRD"))) And &HFF00
         srt = srt / (2 ^ 8)
-        SampleRateOptions = (0.8192 * 1000.0) / (2 ^ srt)
-        Return SampleRateOptions
+        sampleRate = (0.8192 * 1000.0) / (2 ^ srt)
+        Return sampleRate
     End Function
     ''' <summary>
     ''' In real-time mode, writes a numbered row for each sample of the selected axis: 255 after
@@ -778,8 +770,7 @@ Public Class adis16228control
         readItems(1) = Reg("ENDURANCE_LWR")
         Dim readValues() As UInteger = Dut.ReadUnsigned(readItems)
         'combine values into a 32 bit word
-        Dim data As UInt32 = (readValues(0) << 16) Or readValues(1)
-        Return data
+        Return (readValues(0) << 16) Or readValues(1)
     End Function
     ''' <summary>
     ''' dio must be 1 or 2. Only bits 2:0 of MSC_CTRL change, and bits above 15 are cleared by the
@@ -810,12 +801,11 @@ Public Class adis16228control
     ''' and not rethrown, so callers carry on.
     ''' </summary>
     Public Overridable Sub writeCommand(ByVal cmdKey As String) Implements iVIBEcontrol.writeCommand
-        Dim key As RegMapClasses.CommandClass = Nothing
+        Dim cmd As RegMapClasses.CommandClass = Nothing
         Try
-            key = cmdCollection(cmdKey)
-            Dim CommandRegItem As RegMapClasses.RegClass = Reg(key.RegLabel)
-            Dim ms As Integer = key.Delay
-            Dut.WriteCommand(CommandRegItem, key)
+            cmd = cmdCollection(cmdKey)
+            Dim cmdReg As RegMapClasses.RegClass = Reg(cmd.RegLabel)
+            Dut.WriteCommand(cmdReg, cmd)
         Catch ex As Exception
             Dim s As String = vbCrLf & "writeCommand (" & cmdKey & ") was not executed."
             MsgBox(ex.Message & s, MsgBoxStyle.Critical)
@@ -826,9 +816,6 @@ Public Class adis16228control
     ''' bit 7 to go low, then high, polling every 1 ms.
     ''' </summary>
     Public Function waitForDR() As Boolean Implements iVIBEcontrol.waitForDR
-        Dim cnt As Integer = 0
-        Dim lowCnt As Integer = 0
-        Dim highcnt As Integer = 0
         Dim DrStatus As Boolean = True
         userCancel = False
         'First wait for the status bit to go low
@@ -837,7 +824,6 @@ Public Class adis16228control
             Dim v As Integer = Dut.ReadUnsigned(Reg("STATUS")) And &H80S
             v = v / (&H80)
             If v = 0 Then DrStatus = False
-            lowCnt = lowCnt + 1
 
             System.Threading.Thread.Sleep(1)
         End While
@@ -847,7 +833,6 @@ Public Class adis16228control
             Dim v As Integer = Dut.ReadUnsigned(Reg("STATUS")) And &H80S
             v = v / (&H80)
             If v = 1 Then DrStatus = False
-            highcnt = highcnt + 1
             System.Threading.Thread.Sleep(1)
         End While
         ' Returns True after a cancel too. Check userCancel to tell a cancel from a completed
@@ -859,15 +844,11 @@ Public Class adis16228control
     ''' if bit 7 is already high, and it polls without sleeping.
     ''' </summary>
     Public Function waitForDRstatusLevel() As Boolean
-        Dim cnt As Integer = 0
-        Dim highcnt As Integer = 0
         Dim DrStatus As Boolean = True
-        DrStatus = True
         While Not userCancel And DrStatus
             Dim v As Integer = Dut.ReadUnsigned(Reg("STATUS")) And &H80S
             v = v / (&H80)
             If v = 1 Then DrStatus = False
-            highcnt = highcnt + 1
         End While
         Return True
     End Function
@@ -915,22 +896,18 @@ Public Class adis16228control
     ''' </summary>
     Public Function waitForGPIO2Levels() As Boolean   'use wait for DR to make edge sensitive
         Dim rtval As Boolean = True
-        Dim lowcnt As Integer = 0
-        Dim highcnt As Integer = 0
         Dim DrStatus As Boolean = False
         userCancel = False
         Do
             DrStatus = Spi.ReadPin(Spi.ReadyPin)
             Threading.Thread.Sleep(10)
             Application.DoEvents()
-            lowcnt = lowcnt + 1
         Loop Until DrStatus Or userCancel
         While DrStatus And Not userCancel
             'Check the sensor again
             DrStatus = Spi.ReadPin(Spi.ReadyPin)
             Threading.Thread.Sleep(10)
             Application.DoEvents()
-            highcnt = highcnt + 1
         End While
         rtval = Not userCancel
         Return rtval
