@@ -248,32 +248,30 @@ Public Class adis16227control : Inherits System.EventArgs
     End Function
     Public Function AlarmsReadSRO(ByVal SROpt As Integer) As AlarmsClass.LsbValuesArray
         Dim alarmValuePointerValue As UInt32 = 0
-        Dim LocalSROpt As UInt32 = 0
-        Dim word As UInt32 = 0
+        Dim alarmSlot As UInt32 = 0
         Dim Values As New AlarmsClass.LsbValuesArray
 
-        LocalSROpt = 1
+        alarmSlot = 1
         ' Only indices 1 to 6 are filled, so element 0 of every array in the result is never set
         ' by this method.
-        Do Until LocalSROpt >= 7
+        Do Until alarmSlot >= 7
 
             ' The pointer holds the sample-rate option in the high byte and the alarm index in the
             ' low byte. For example, option 2 and index 3 give &H203.
-            alarmValuePointerValue = (CUInt(SROpt * 2 ^ 8) Or LocalSROpt)
+            alarmValuePointerValue = (CUInt(SROpt * 2 ^ 8) Or alarmSlot)
             ' The order is pointer first, then the COMMAND write, then the reads, so every read
             ' belongs to the entry selected by the pointer.
             Dut.WriteUnsigned(Reg.Item("ALM_PNTR"), alarmValuePointerValue)
             Dut.WriteUnsigned(Reg.Item("COMMAND"), &H4000)
-            word = Dut.ReadUnsigned(Reg.Item("ALM_F_LOW"))
-            Values.frequencyLow(LocalSROpt) = word
-            Values.frequencyHigh(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_F_HIGH"))
-            Values.X1(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG1"))
-            Values.X2(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG2"))
-            Values.Y1(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG1"))
-            Values.Y2(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG2"))
-            Values.Z1(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG1"))
-            Values.Z2(LocalSROpt) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG2"))
-            LocalSROpt = LocalSROpt + 1
+            Values.frequencyLow(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_F_LOW"))
+            Values.frequencyHigh(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_F_HIGH"))
+            Values.X1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG1"))
+            Values.X2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG2"))
+            Values.Y1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG1"))
+            Values.Y2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG2"))
+            Values.Z1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG1"))
+            Values.Z2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG2"))
+            alarmSlot = alarmSlot + 1
         Loop
         Return Values
     End Function
@@ -282,7 +280,6 @@ Public Class adis16227control : Inherits System.EventArgs
     ''' come first, before any pointer or value is written.
     ''' </summary>
     Public Overridable Sub AlarmsWrite(ByVal aLsbs() As AlarmsClass.LsbValuesArray) Implements iVIBEcontrol.AlarmsWrite
-        Dim values(3) As AlarmsClass.LsbValuesArray
         Dim alarmValuePointerValue As UInt32 = 0
         Dim valueSelect As Integer
         Dim SROptSelect As Integer
@@ -327,8 +324,7 @@ Public Class adis16227control : Inherits System.EventArgs
     ''' takes no part in the decoding.
     ''' </summary>
     Public Sub RecInfo_Decode(ByVal Info1 As UInt32, ByVal Info2 As UInt32)
-        Dim masker1 As Double = &H3000
-        masker1 = &HC000
+        Dim masker1 As Double = &HC000
         ' The masked value divided by 2^14 is an exact integer from 0 to 3, so one of the four
         ' branches always matches.
         Dim SR As Single = CInt((Info1 And masker1) / 2 ^ 14)
@@ -385,10 +381,7 @@ Public Class adis16227control : Inherits System.EventArgs
     End Function
     Public Overridable Function readSelectedAxis(ByVal reglist As System.Collections.Generic.IEnumerable(Of RegClass), _
                                                    ByVal nSamples As UInt32) As Double() Implements iVIBEcontrol.readSelectedAxis
-        Dim selAxisData() As Double = {}
-        Dim readD() As Double = Dut.ReadScaledValue(reglist, nSamples)
-
-        Return readD
+        Return Dut.ReadScaledValue(reglist, nSamples)
     End Function
     ''' <summary>
     ''' Only REC_CTRL bits 1:0 are used, and a value of 3 leaves RecordMode unchanged. Each match
@@ -798,7 +791,6 @@ Public Class adis16227control : Inherits System.EventArgs
         Try
             cmd = cmdCollection.Item(cmdKey)
             Dim rc As RegClass = Me.Reg.Item(cmd.RegLabel)
-            Dim cmdDly As Integer = cmd.Delay
             Dut.WriteCommand(rc, cmd)
 
         Catch ex As Exception
@@ -811,7 +803,6 @@ Public Class adis16227control : Inherits System.EventArgs
     ''' message if the bit was not seen in that time.
     ''' </summary>
     Public Function waitForDR() As Boolean Implements iVIBEcontrol.waitForDR
-        Dim cnt As Integer = 0
         Dim tsp As New TimeSpan(0, 0, 0, 0)
         Dim t0 As TimeSpan = Now.TimeOfDay
         Dim tMax As New TimeSpan(0, 0, 5)
@@ -821,7 +812,6 @@ Public Class adis16227control : Inherits System.EventArgs
                 polling = False
             End If
             tsp = Now.TimeOfDay - t0
-            cnt += 1
         Loop
         'If retries have reached max, exit SUB.
         If tsp > tMax Then
@@ -837,16 +827,14 @@ Public Class adis16227control : Inherits System.EventArgs
     ''' </summary>
     Public Function waitForGPIO() As Boolean Implements iVIBEcontrol.waitForGPIO
         Dim gio As New Gpio(dConSdp, 0)
-        gio.configOutput(CByte(2))
-        Dim gpioDio2 As New gpioBit(gio, CByte(2))
+        gio.configOutput(2)
+        Dim gpioDio2 As New gpioBit(gio, 2)
         gpioDio2.configInput()
-        Dim cnt As Integer = 0
 
         Dim polling As Boolean = True
         userCancel = False
         Do
             polling = gpioDio2.Read
-            cnt += 1
         Loop While polling And (Not userCancel)
         Return Not polling   'active high
 
@@ -854,10 +842,9 @@ Public Class adis16227control : Inherits System.EventArgs
     Public Function waitForGPIO2Levels() As Boolean Implements iVIBEcontrol.waitForGPIO2Levels
         Dim ok As Boolean = True
         Dim gio As New Gpio(dConSdp, 0)
-        gio.configOutput(CByte(2))
-        Dim gpioDio2 As New gpioBit(gio, CByte(2))
+        gio.configOutput(2)
+        Dim gpioDio2 As New gpioBit(gio, 2)
         gpioDio2.configInput()
-        Dim cnt As Integer = 0
         Dim polling As Boolean = True
         userCancel = False
 
@@ -865,12 +852,10 @@ Public Class adis16227control : Inherits System.EventArgs
         ' seen. This also has no timeout and gives False whenever userCancel was set.
         Do
             polling = gpioDio2.Read
-            cnt += 1
         Loop While (Not polling) And (Not userCancel)
 
         Do While polling And (Not userCancel)
             polling = gpioDio2.Read
-            cnt += 1
         Loop
         ok = Not polling                   'active high
         If userCancel Then
@@ -940,12 +925,12 @@ Public Class adis16227control : Inherits System.EventArgs
             Throw New ArgumentException("Value passed to dec2bcd out of range. Valid range is 0<=dec<=9999")
         End If
 
-        Dim digit As UInt16
+        Dim position As UInt16
         Dim bcdDigit As UInt16
         Dim sft As Integer
-        For digit = 0 To 3
+        For position = 0 To 3
             bcdDigit = Convert.ToUInt16(dec Mod 10)
-            sft = digit * 4
+            sft = position * 4
             bcdDigit = bcdDigit << sft
             rx = rx Or bcdDigit
             dec = dec \ 10
