@@ -238,15 +238,14 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
     End Function
 
     Public Function AlarmsReadSRO(ByVal SROpt As Integer) As AlarmsClass.LsbValuesArray Implements iVIBEcontrol.AlarmsReadSRO
-        Dim pntra As UInt32 = 0
-        Dim ptrb As UInt32 = 0
-        Dim freq As UInt32 = 0
+        Dim pntr As UInt32 = 0
+        Dim alarmSlot As UInt32 = 0
         Dim almsro As New AlarmsClass.LsbValuesArray
 
-        ptrb = 1
+        alarmSlot = 1
         ' Only entries 1 to 6 are read, so index 0 of every array in the result stays at its
         ' default.
-        Do Until ptrb > 6
+        Do Until alarmSlot > 6
 
             'Alarm Table Pointer, page 22
             'bits 7:0 register address 
@@ -257,24 +256,23 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
             'index increments by k*80.
             'k is allowed to range from 0 to 3.
             'k corresponds to four SROpt's
-            pntra = (SROpt * 256) Or ptrb
-            Dut.WriteUnsigned(Reg.Item("ALM_PNTR"), pntra)
+            pntr = (SROpt * 256) Or alarmSlot
+            Dut.WriteUnsigned(Reg.Item("ALM_PNTR"), pntr)
 
             ' The command word 16384 (bit 14) is written after each pointer write and before the
             ' alarm registers are read. Keep that order when adding registers to this loop.
             Dut.WriteUnsigned(Reg.Item("COMMAND"), (2 ^ 14))
 
             'read alarm settings
-            freq = Dut.ReadUnsigned(Reg.Item("ALM_F_LOW"))
-            almsro.frequencyLow(ptrb) = freq
-            almsro.frequencyHigh(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_F_HIGH"))
-            almsro.X1(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG1"))
-            almsro.X2(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG2"))
-            almsro.Y1(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG1"))
-            almsro.Y2(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG2"))
-            almsro.Z1(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG1"))
-            almsro.Z2(ptrb) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG2"))
-            ptrb += 1
+            almsro.frequencyLow(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_F_LOW"))
+            almsro.frequencyHigh(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_F_HIGH"))
+            almsro.X1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG1"))
+            almsro.X2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_X_MAG2"))
+            almsro.Y1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG1"))
+            almsro.Y2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Y_MAG2"))
+            almsro.Z1(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG1"))
+            almsro.Z2(alarmSlot) = Dut.ReadUnsigned(Reg.Item("ALM_Z_MAG2"))
+            alarmSlot += 1
         Loop
         Return almsro
     End Function
@@ -284,8 +282,7 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
     ''' partway through, after the earlier entries are already written.
     ''' </summary>
     Public Overridable Sub AlarmsWrite(ByVal aLsbs As AlarmsClass.LsbValuesArray()) Implements iVIBEcontrol.AlarmsWrite
-        Dim aplsbs(3) As AlarmsClass.LsbValuesArray
-        Dim pntra As UInt32 = 0
+        Dim pntr As UInt32 = 0
         Dim sroStep As Integer = 0
         Dim almStep As Integer = 0
 
@@ -304,8 +301,8 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
                 'index increments by k*80.
                 'k is allowed to range from 0 to 3.
                 'k corresponds to four SROpt's
-                pntra = ((sroStep * 256)) Or almStep
-                Dut.WriteUnsigned(Reg.Item("ALM_PNTR"), pntra)
+                pntr = ((sroStep * 256)) Or almStep
+                Dut.WriteUnsigned(Reg.Item("ALM_PNTR"), pntr)
 
                 'write alarm settings
                 Dut.WriteUnsigned(Reg.Item("ALM_F_LOW"), aLsbs(sroStep).frequencyLow(almStep))
@@ -344,8 +341,6 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         ' option of 0 to 3.
         recInfo.sampleRateOpt = ((Info1 And Bits) / 16384)
 
-        Bits = 12288
-
         Bits = 3072
         ' Bits 11:10 (mask 3072 = &HC00) divided by 1024 give a code of 0 to 3. Every code is
         ' mapped below, so RangeG is always set.
@@ -361,7 +356,6 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
             recInfo.RangeG = 20
         End If
 
-        Bits = 511
         Bits = 15
         ' The low four bits of REC_INFO2 give an average count of 0 to 15.
         recInfo.AvgCnt = ((Info2 And Bits) / 1)
@@ -369,10 +363,6 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         Dim Fmax As Single = 10240
         ' The 10240 bandwidth halves for each count. For example, AvgCnt 3 gives 10240 / 8 = 1280.
         recInfo.Fmax = Fmax / (2 ^ recInfo.AvgCnt)
-
-
-
-        Bits = 2 ^ 0 + 2 ^ 1
 
     End Sub
 
@@ -397,11 +387,8 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
 
     Public Overridable Function readSelectedAxis(ByVal reglist As IEnumerable(Of RegMapClasses.RegClass), _
                                        ByVal nSamples As UInt32) As Double() Implements iVIBEcontrol.readSelectedAxis
-        Dim data() As Double = {}
         'Reading data
-        data = Dut.ReadScaledValue(reglist, nSamples)
-
-        Return data
+        Return Dut.ReadScaledValue(reglist, nSamples)
     End Function
 
     Public Sub RecordControl_Read() Implements iVIBEcontrol.RecordControl_Read
@@ -507,13 +494,13 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         'do not include the bulk upload commands
 
         'check that the right product is selected
-        Dim prodString As UInt32 = Dut.ReadUnsigned(Reg.Item("PROD_ID"))
+        Dim actualProd As UInt32 = Dut.ReadUnsigned(Reg.Item("PROD_ID"))
         ' On a mismatch, the text from the information box above is included in this message. The
         ' SPI settings below are then not applied.
-        If prodString <> prodNumber Then
+        If actualProd <> prodNumber Then
             msg = msg & "The selected device number, " & prodNumber.ToString & _
                            ", does not match" & vbCrLf
-            msg = msg & "the PROD_ID register value, " & prodString.ToString & _
+            msg = msg & "the PROD_ID register value, " & actualProd.ToString & _
                            ", read from the device."
             msg = msg & vbCrLf & vbCrLf & "Cannot complete DUT initialization."
             msg = msg & vbCrLf & vbCrLf & "Please check your device selection."
@@ -536,18 +523,18 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
             Return False
         End If
 
-        Dim LSB2Units As Boolean = True
+        Dim twosComp As Boolean = True
         ' In the FFT modes the buffers are decoded as unsigned; in the other modes as two's
         ' complement.
         If RecordMode = iVIBEcontrol.CapMode.manualFFT Or
             RecordMode = iVIBEcontrol.CapMode.AutomaticFFT Then
-            LSB2Units = False
+            twosComp = False
         End If
         ' These flags live on the shared register map, so other readers of X_BUF, Y_BUF and Z_BUF
         ' see them until they are restored below.
-        Reg.Item("X_BUF").IsTwosComp = LSB2Units
-        Reg.Item("Y_BUF").IsTwosComp = LSB2Units
-        Reg.Item("Z_BUF").IsTwosComp = LSB2Units
+        Reg.Item("X_BUF").IsTwosComp = twosComp
+        Reg.Item("Y_BUF").IsTwosComp = twosComp
+        Reg.Item("Z_BUF").IsTwosComp = twosComp
 
         'Reading data
         Sensor(sensorSelected).dataX = Dut.ReadScaledValue(Reg.Item("X_BUF"), CUInt(BufferWidth))
@@ -556,10 +543,10 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
 
         ' The range is read after the buffers and decides the divisor applied to them.
         RecInfo_Read()
-        Dim RV As Integer = recInfo.RangeG
+        Dim deviceRange As Integer = recInfo.RangeG
         ' The divisor is 20 for 1 g, 4 for 5 g, 2 for 10 g and 1 for 20 g. The FFT modes double
         ' it. For example, 5 g in automatic FFT mode divides each sample by 8.
-        Select Case RV
+        Select Case deviceRange
             Case 1
                 DivConst = 20
             Case 5
@@ -626,7 +613,7 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         Else 'use internal calculation
             ' Bits 15:8 of SMPL_PRD give the exponent. For example, a value of &H0200 gives 2, so
             ' 819.2 / 4 = 204.8 Hz.
-            sro = ((Dut.ReadUnsigned(Reg.Item("SMPL_PRD")) And CUInt(65280)) / 256)
+            sro = ((Dut.ReadUnsigned(Reg.Item("SMPL_PRD")) And 65280UI) / 256)
             sr = 819.2 / (2 ^ sro)
         End If
         Return sr
@@ -705,16 +692,16 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         End If
 
         'preserve the register with 0's in the configuration bits
-        Dim MSC_CTRLwrite As UInt32 = (Dut.ReadUnsigned(Reg.Item("MSC_CTRL")) And CUInt(&HFFF8))
+        Dim MSC_CTRLwrite As UInt32 = (Dut.ReadUnsigned(Reg.Item("MSC_CTRL")) And &HFFF8UI)
 
         'set enable
         If Enable Then
-            MSC_CTRLwrite = MSC_CTRLwrite Or CUInt(&H4)
+            MSC_CTRLwrite = MSC_CTRLwrite Or &H4UI
         End If
 
         'set polarity
         If Polarity Then
-            MSC_CTRLwrite = MSC_CTRLwrite Or CUInt(&H2)
+            MSC_CTRLwrite = MSC_CTRLwrite Or &H2UI
         End If
 
         'set DIO
@@ -731,7 +718,7 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
 
     Public Sub ResetDut() Implements iVIBEcontrol.ResetDut
         ' Command word 128 written to COMMAND.
-        Dut.WriteUnsigned(Reg.Item("COMMAND"), CUInt(128))
+        Dut.WriteUnsigned(Reg.Item("COMMAND"), 128)
     End Sub
 
     Public Overridable Sub writeCommand(ByVal cmdKey As String) Implements iVIBEcontrol.writeCommand
@@ -741,7 +728,6 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
             ' callers continue either way.
             cmd = cmdCollection.Item(cmdKey)
             Dim cmdReg As RegMapClasses.RegClass = Reg.Item(cmd.RegLabel)
-            Dim cmddelay As Integer = cmd.Delay
             Dut.WriteCommand(cmdReg, cmd)
         Catch ex As Exception
             Dim msg As String = vbCrLf & "writeCommand (" & cmdKey & ") was not executed."
@@ -762,7 +748,7 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         Try
             ' Any failure of this read, including a data ready wait that does not complete, is
             ' reported as False rather than thrown.
-            Dut.ReadUnsigned(regColl, CUInt(1))
+            Dut.ReadUnsigned(regColl, 1)
         Catch ex As Exception
             WaitDR = False
         End Try
@@ -778,9 +764,8 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
     Public Function waitForGPIO() As Boolean
         Dim gp As New AdisApi.Gpio(dConSdp, 0)
         gp.configOutput(2)
-        Dim gpioDataReady As New adisInterface.gpioBit(gp, CByte(2))
+        Dim gpioDataReady As New adisInterface.gpioBit(gp, 2)
         gpioDataReady.configInput()
-        Dim ct As Integer = 0 'loop count
 
         Dim drValue As Boolean = True
         ' userCancel is cleared on entry, so only a cancel set while the loop runs stops it. There
@@ -788,7 +773,6 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         userCancel = False
         Do
             drValue = gpioDataReady.Read()
-            ct += 1
         Loop While drValue And Not userCancel
         ' True means the input went low. False means the loop ended by cancel while the input was
         ' still high.
@@ -821,7 +805,7 @@ Public Class adis16223control : Inherits System.EventArgs : Implements iVIBEcont
         ' Four nibbles are decoded, least significant first, and bits above 15 are ignored. For
         ' example, &H1234 gives 1234. Any nibble above 9 returns -1 at once.
         For sh = 0 To 3
-            d = CInt(word And CUInt(&HF))
+            d = CInt(word And &HFUI)
             If d > 9 Then
                 Return -1
             Else
