@@ -395,12 +395,10 @@ Public Class adis16228control
     Public Sub RecInfo_Decode(ByVal Info1 As UInt32, ByVal Info2 As UInt32)
         Dim mask As Double = &HC000
         Dim rangeCode As Double
-        Dim Info1_temp As Double = Info1
-        Dim Info2_temp As Double = Info2
         With Me
-            recInfo.sampleRateOpt = (Info1_temp And mask) / (2 ^ (14))
+            recInfo.sampleRateOpt = (Info1 And mask) / (2 ^ (14))
             mask = &HC00
-            rangeCode = (Info1_temp And mask) / (2 ^ (10))
+            rangeCode = (Info1 And mask) / (2 ^ (10))
             Select Case rangeCode
                 Case 0
                     recInfo.RangeG = 1
@@ -414,7 +412,7 @@ Public Class adis16228control
             mask = &HF
             ' The low four bits of REC_INFO2 give AvgCnt 0..15. Fmax is 10240 / 2^AvgCnt, so
             ' AvgCnt 2 gives 2560.
-            recInfo.AvgCnt = (Info2_temp And mask) / (2 ^ (0))
+            recInfo.AvgCnt = (Info2 And mask) / (2 ^ (0))
             Dim divisor_f As Single = &H2800
             recInfo.Fmax = CSng(divisor_f / (2 ^ .recInfo.AvgCnt))
         End With
